@@ -908,6 +908,28 @@ Partial Public Class BP_ScatterAVGChart
         End If
     End Sub
 
+    ''' <summary>
+    ''' The diastolic reading marker of mode 1: a triangle size px wide centred at (x, y).
+    ''' </summary>
+    Private Function getPointArry_3(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+        Return getPointArry(x, y, 0, size)
+    End Function
+
+    ''' <summary>
+    ''' The systolic average marker: a diamond that fills the box from x to x + 2 * size, centred
+    ''' on row y, as large as the diastolic average's square beside it.
+    ''' </summary>
+    Private Function getPointArry_0(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+        Return New PointF() {New PointF(x, y), New PointF(x + size, y - size), New PointF(x + 2 * size, y), New PointF(x + size, y + size)}
+    End Function
+
+    ''' <summary>
+    ''' The legend's systolic-average symbol: getPointArry_0's diamond centred at (x, y).
+    ''' </summary>
+    Private Function getPointArry2(ByVal x As Single, ByVal y As Single) As PointF()
+        Return getPointArry_0(x - PointSize2, y, PointSize2)
+    End Function
+
     Private Sub BP_ScatterAVGChart_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
