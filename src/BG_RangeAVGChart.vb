@@ -116,6 +116,8 @@ Public Class BG_RangeAVGChart
     End Function
 
     Public Function DrawGraph() As Boolean
+        ' The title and the axis top change these for this call only, so each call lays out alike.
+        Dim savedUBoundary As Single = UBoundary, savedYscale_Max As UShort = Yscale_Max
 
         Try
             Dim txt As String
@@ -263,6 +265,8 @@ Public Class BG_RangeAVGChart
         Catch ex As Exception
             Debug.Print(ex.Message)
             Return False
+        Finally
+            UBoundary = savedUBoundary : Yscale_Max = savedYscale_Max
         End Try
 
         Return True

@@ -295,7 +295,9 @@ Public Class BG_ScatterAVGChart
     ''' <remarks></remarks>
     Public Function DrawGraph() As Boolean
         ' Redraws the whole bitmap from the stored data. Later steps paint over earlier ones, so
-        ' the order matters. The plot frame is drawn last so it stays on top.
+        ' the order matters. The plot frame is drawn last so it stays on top. The title, the
+        ' legend and the axis top change the margins and Yscale_Max for this call only.
+        Dim savedUBoundary As Single = UBoundary, savedDBoundary As Single = DBoundary, savedYscale_Max As UInt16 = Yscale_Max
         Try
             PictureMain.BackColor = PicColor
             oSolidBrush.Color = PicColor
@@ -850,6 +852,8 @@ Public Class BG_ScatterAVGChart
         Catch ex As Exception
             Debug.Print(ex.Message)
             Return False
+        Finally
+            UBoundary = savedUBoundary : DBoundary = savedDBoundary : Yscale_Max = savedYscale_Max
         End Try
         Return True
     End Function
@@ -1005,8 +1009,8 @@ Public Class BG_ScatterAVGChart
     'Graph
     Dim Xscale_Max As UInt16 = 3
     ''' <summary>
-    ''' Holds the largest value added until DrawGraph runs. After DrawGraph it holds the axis top
-    ''' that MaxY chose.
+    ''' Holds the largest value added. While DrawGraph runs it holds the axis top that MaxY chose,
+    ''' and the largest value again once it returns.
     ''' </summary>
     Dim Yscale_Max As UInt16 = 0
     ''' <summary>

@@ -104,6 +104,8 @@ Partial Public Class BP_RangeAVGChart
         Return True
     End Function
     Public Function DrawGraph() As Boolean
+        ' The title and the axis top change these for this call only, so each call lays out alike.
+        Dim savedUBoundary As Single = UBoundary, savedYscale_Max As UInt16 = Yscale_Max
         Try
             PictureMain.BackColor = PicColor
             'Define Canvas
@@ -283,6 +285,8 @@ Partial Public Class BP_RangeAVGChart
         Catch ex As Exception
             Debug.Print(ex.Message)
             Return False
+        Finally
+            UBoundary = savedUBoundary : Yscale_Max = savedYscale_Max
         End Try
         Return True
     End Function

@@ -285,6 +285,9 @@ Partial Public Class BP_ScatterAVGChart
 
         Dim i, j As Short
         Dim p As UShort
+        ' The title, the legend and MaxY change these for this call only, so each call lays out alike.
+        Dim savedUBoundary As Single = UBoundary, savedDBoundary As Single = DBoundary
+        Dim savedYscale_Max As UShort = Yscale_Max, savedYUnitLabel As UShort = YUnitLabel
         Try
 
             Me.PictureMain.BackColor = PicColor
@@ -779,6 +782,9 @@ Partial Public Class BP_ScatterAVGChart
         Catch ex As Exception
             Debug.Print(ex.Message)
             Return False
+        Finally
+            UBoundary = savedUBoundary : DBoundary = savedDBoundary
+            Yscale_Max = savedYscale_Max : YUnitLabel = savedYUnitLabel
         End Try
         Return True
 
