@@ -610,7 +610,7 @@ Partial Public Class BP_ScatterAVGChart
                         Me.oSolidBrush.Color = Color.Blue
                         Me.PointSize = 3
                         oG.FillPolygon(oSolidBrush, getPointArry(s, YAxisPoint(DiaAVGPoint(l)), 10))
-                        AddAVGHashTable(s, Me.YAxisPoint(DiaAVGPoint(l)) - PointSize2, DiaAVGPoint(l).ToString)
+                        AddAVGHashTable(s + 10 - PointSize2, Me.YAxisPoint(DiaAVGPoint(l)) - PointSize2, DiaAVGPoint(l).ToString)
 
                         oG.DrawString(Math.Round(DiaAVGPoint(l)), oFont, oSolidBrush_AVG, s + PointSize2 * 5, YAxisPoint(DiaAVGPoint(l) + PointSize2 * 2))
                     End If
@@ -652,7 +652,7 @@ Partial Public Class BP_ScatterAVGChart
                         Me.oSolidBrush.Color = Color.Blue
                         Me.PointSize = 3
                         oG.FillPolygon(oSolidBrush, getPointArry(s, YAxisPoint(SysAVGPoint(l)), -10))
-                        AddAVGHashTable(s, Me.YAxisPoint(SysAVGPoint(l)) - PointSize2, SysAVGPoint(l).ToString)
+                        AddAVGHashTable(s - 10 - PointSize2, Me.YAxisPoint(SysAVGPoint(l)) - PointSize2, SysAVGPoint(l).ToString)
 
                         oG.DrawString(Math.Round(SysAVGPoint(l)), oFont, oSolidBrush_AVG, s - PointSize2 * 5 * 2, YAxisPoint(SysAVGPoint(l) + PointSize2 * 2))
                     End If
