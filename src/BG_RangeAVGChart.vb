@@ -279,10 +279,10 @@ Public Class BG_RangeAVGChart
     ''' </summary>
     Private Sub AddHashTable(ByVal x As Single, ByVal y As Single, ByVal h As Single, ByVal str As String)
         Dim i As UShort
-        Dim j As UShort
+        Dim j As Integer
         Dim tpoint As Point
         For i = 0 To CUShort(RangeBarSize * 2 - 1)
-            For j = 0 To CUShort(h - 1)
+            For j = 0 To CInt(h - 1)
                 tpoint = New Point(CInt(x + i), CInt(y + j))
                 If Not HPoint.Contains(tpoint) Then
                     HPoint.Add(tpoint, str)

@@ -403,7 +403,7 @@ Partial Public Class BP_RangeAVGChart
     ''' </summary>
     Private Sub AddHashTable(ByVal x As Single, ByVal y As Single, ByVal h As Single, ByVal str As String)
         For i As UInt16 = 0 To RangeBarSize * 2 - 1
-            For j As UInt16 = 0 To h - 1
+            For j As Integer = 0 To h - 1
                 Dim pt1 As New Point(x + i, y + j)
                 If Not HPoint.Contains(pt1) Then
                     HPoint.Add(pt1, str)

@@ -21,6 +21,14 @@ Public Class RangeChartTests
         Assert.Equal(Color.LightYellow.ToArgb(), pic.GetPixel(60, 135).ToArgb())
         ' d3 has no average: no bar where its range would be.
         Assert.Equal(Color.LightYellow.ToArgb(), pic.GetPixel(300, 135).ToArgb())
+
+        ' A day whose readings are all alike makes a bar of no height; the rest is still drawn.
+        Dim flat As New BG_RangeAVGChart With {.Width = 270, .Height = 370, .MaxyDivInteger = 2}
+        flat.initializeChart()
+        flat.AddPoint("d1", 150, 150, 150)
+        flat.AddPoint("d2", 180, 120, 160)
+        Assert.True(flat.DrawGraph())
+        Assert.True(Near(Picture(flat), 200, 160, Color.Red))
     End Sub
 
     <Fact>
@@ -43,6 +51,14 @@ Public Class RangeChartTests
         Assert.Equal(Color.Yellow.ToArgb(), pic.GetPixel(60, 195).ToArgb())
         Assert.Equal(Color.LightGray.ToArgb(), pic.GetPixel(60, 225).ToArgb())
         Assert.Equal(Color.Pink.ToArgb(), pic.GetPixel(60, 255).ToArgb())
+
+        ' A day whose readings are all alike makes bars of no height; the rest is still drawn.
+        Dim flat As New BP_RangeAVGChart With {.Width = 270, .Height = 370}
+        flat.initializeChart()
+        flat.AddPoint("d1", 140, 140, 140, 90, 90, 90)
+        flat.AddPoint("d2", 160, 130, 145, 90, 70, 80)
+        Assert.True(flat.DrawGraph())
+        Assert.True(Near(Picture(flat), 200, 175, Color.Red))
     End Sub
 
 End Class
