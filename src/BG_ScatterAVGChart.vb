@@ -512,9 +512,10 @@ Public Class BG_ScatterAVGChart
                                         oG.FillEllipse(oSolidBrush, LBoundary + (pointWidth1 * index2 + XPoint * (XIndex - 1)) - PointSize, YAxisPoint(Draw_Avg_Line_Point1(key).Item(index2 - 1).MValue) - PointSize, PointSize * 2, PointSize * 2)
                                 End Select
 
-                                AVGPoint_Temp.Add(Draw_Avg_Line_Point1(key).Item(0).MValue) '在画平均点时，把所有的点放在 AVGPoint_Temp 中
                             End If
                         Next
+                        ' One value a slot, 0 included, so that index i stays slot i.
+                        AVGPoint_Temp.Add(Draw_Avg_Line_Point1(key).Item(0).MValue)
                     End If
 
                     XIndex += 1
@@ -567,9 +568,10 @@ Public Class BG_ScatterAVGChart
                                         oG.FillEllipse(oSolidBrush, LBoundary + (pointWidth2 * index2 + XPoint * (XIndex - 1)) - PointSize, YAxisPoint(Draw_Avg_Line_Point2(key).Item(index2 - 1).MValue) - PointSize, PointSize * 2, PointSize * 2)
                                 End Select
 
-                                AVGPoint_Temp.Add(Draw_Avg_Line_Point2(key).Item(0).MValue) '在画平均点时，把所有的点放在 AVGPoint_Temp 中
                             End If
                         Next
+                        ' One value a slot, 0 included, so that index i stays slot i.
+                        AVGPoint_Temp.Add(Draw_Avg_Line_Point2(key).Item(0).MValue)
                     End If
 
                     XIndex += 1
@@ -616,9 +618,10 @@ Public Class BG_ScatterAVGChart
                                         oG.FillEllipse(oSolidBrush, LBoundary + (pointWidth2 * index2 + XPoint * (XIndex - 1)) - PointSize, YAxisPoint(Draw_Avg_Line_Point2(key).Item(index2 - 1).MValue) - PointSize, PointSize * 2, PointSize * 2)
                                 End Select
 
-                                AVGPoint_Temp.Add(Draw_Avg_Line_Point2(key).Item(0).MValue) '在画平均点时，把所有的点放在 AVGPoint_Temp 中
                             End If
                         Next
+                        ' One value a slot, 0 included, so that index i stays slot i.
+                        AVGPoint_Temp.Add(Draw_Avg_Line_Point2(key).Item(0).MValue)
                     End If
 
                     XIndex += 1
@@ -665,9 +668,10 @@ Public Class BG_ScatterAVGChart
                                         oG.FillEllipse(oSolidBrush, LBoundary + (pointWidth3 * index2 + XPoint * (XIndex - 1)) - PointSize, YAxisPoint(Draw_Avg_Line_Point3(key).Item(index2 - 1).MValue) - PointSize, PointSize * 2, PointSize * 2)
                                 End Select
 
-                                AVGPoint_Temp.Add(Draw_Avg_Line_Point3(key).Item(0).MValue) '在画平均点时，把所有的点放在 AVGPoint_Temp 中
                             End If
                         Next
+                        ' One value a slot, 0 included, so that index i stays slot i.
+                        AVGPoint_Temp.Add(Draw_Avg_Line_Point3(key).Item(0).MValue)
                     End If
 
                     XIndex += 1
@@ -714,9 +718,10 @@ Public Class BG_ScatterAVGChart
                                         oG.FillEllipse(oSolidBrush, LBoundary + (pointWidth4 * index2 + XPoint * (XIndex - 1)) - PointSize, YAxisPoint(Draw_Avg_Line_Point4(key).Item(index2 - 1).MValue) - PointSize, PointSize * 2, PointSize * 2)
                                 End Select
 
-                                AVGPoint_Temp.Add(Draw_Avg_Line_Point4(key).Item(0).MValue) '在画平均点时，把所有的点放在 AVGPoint_Temp 中
                             End If
                         Next
+                        ' One value a slot, 0 included, so that index i stays slot i.
+                        AVGPoint_Temp.Add(Draw_Avg_Line_Point4(key).Item(0).MValue)
                     End If
 
                     XIndex += 1

@@ -36,6 +36,19 @@ Public Class ScatterChartTests
         ' The legend's reading dot and average square.
         Assert.True(Near(pic, 54, 386, Color.Blue))
         Assert.True(Near(pic, 162, 386, Color.Red))
+
+        ' A trend value of 0 leaves a gap, and the segments after it stay on their own days.
+        Dim gap As New BG_ScatterAVGChart With {.Width = 470, .Height = 370, .MaxyDivInteger = 2}
+        gap.initializeGraphSheet()
+        Dim trend() As Single = {280, 0, 260, 240}
+        For d As Integer = 0 To 3
+            gap.AddPoint("d" & d, "07:00", 100)
+            gap.Add_Avg_Line_Point1("d" & d, "", trend(d))
+        Next
+        Assert.True(gap.DrawGraph())
+        Dim gapPic As Bitmap = Picture(gap)
+        Assert.False(Near(gapPic, 148, 50, Color.Red))
+        Assert.True(Near(gapPic, 348, 70, Color.Red))
     End Sub
 
     <Fact>
