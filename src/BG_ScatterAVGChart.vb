@@ -760,8 +760,7 @@ Public Class BG_ScatterAVGChart
                     If AVGPoint.Item(iAVG) > 0 Then
                         Select Case AVGPoint.Item(iAVG) > Yscale_Max '超过 Y轴的最高值启示点在最顶部
                             Case True
-                                ' The hover entry is added before the clamp below. The label
-                                ' therefore keeps the unclamped value of the current point.
+                                ' The marker sits on the axis top; its label keeps the real value.
                                 AddAVGHashTable(x2, YAxisPoint(Yscale_Max) - PointSize2, AVGPoint.Item(iAVG).ToString)
                                 oG.FillRectangle(Brushes.Red, x2, YAxisPoint(Yscale_Max) - PointSize2, PointSize2 * 2, PointSize2 * 2)
                             Case False
@@ -769,18 +768,18 @@ Public Class BG_ScatterAVGChart
                                 oG.FillRectangle(Brushes.Red, x2, YAxisPoint(AVGPoint.Item(iAVG)) - PointSize2, PointSize2 * 2, PointSize2 * 2)
                         End Select
                     End If
-                    ' The clamp writes back into AVGPoint itself. The stored averages stay capped
-                    ' at the axis top after this draw.
+                    ' The line's ends are clamped to the axis top; the stored averages stay.
                     If iAVG < AVGPoint.Count - 1 Then
                         If AVGPoint.Item(iAVG) > 0 AndAlso AVGPoint.Item(iAVG + 1) > 0 Then
-                            If AVGPoint.Item(iAVG) > Yscale_Max Then '超过 Y轴的最高值启示点在最顶部
-                                AVGPoint.Item(iAVG) = Yscale_Max
+                            Dim y1 As Single = AVGPoint.Item(iAVG), y2 As Single = AVGPoint.Item(iAVG + 1)
+                            If y1 > Yscale_Max Then '超过 Y轴的最高值启示点在最顶部
+                                y1 = Yscale_Max
                             End If
 
-                            If AVGPoint.Item(iAVG + 1) > Yscale_Max Then '超过 Y轴的最高值启示点在最顶部
-                                AVGPoint.Item(iAVG + 1) = Yscale_Max
+                            If y2 > Yscale_Max Then '超过 Y轴的最高值启示点在最顶部
+                                y2 = Yscale_Max
                             End If
-                            oG.DrawLine(oPen, x2 + PointSize2, YAxisPoint(AVGPoint.Item(iAVG)), x2 + XPoint, YAxisPoint(AVGPoint.Item(iAVG + 1)))
+                            oG.DrawLine(oPen, x2 + PointSize2, YAxisPoint(y1), x2 + XPoint, YAxisPoint(y2))
                         End If
                     End If
                 Next

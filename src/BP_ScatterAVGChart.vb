@@ -518,17 +518,17 @@ Partial Public Class BP_ScatterAVGChart
 
                         If SysAVGPoint(CordinarySYS) > 0 AndAlso SysAVGPoint(CordinarySYS + 1) > 0 Then
 
-                            ' The clamp writes back into SysAVGPoint, so the stored average stays
-                            ' at Yscale_Max after this draw.
-                            If SysAVGPoint(CordinarySYS) > Me.Yscale_Max Then
-                                SysAVGPoint(CordinarySYS) = Me.Yscale_Max
+                            ' The line's ends are clamped to Yscale_Max; the stored averages stay.
+                            Dim y1 As Single = SysAVGPoint(CordinarySYS), y2 As Single = SysAVGPoint(CordinarySYS + 1)
+                            If y1 > Me.Yscale_Max Then
+                                y1 = Me.Yscale_Max
                             End If
 
-                            If SysAVGPoint(CordinarySYS + 1) > Me.Yscale_Max Then
-                                SysAVGPoint(CordinarySYS + 1) = Me.Yscale_Max
+                            If y2 > Me.Yscale_Max Then
+                                y2 = Me.Yscale_Max
                             End If
 
-                            oG.DrawLine(oPen, k + Me.PointSize2, Me.YAxisPoint(SysAVGPoint(CordinarySYS)), k + Me.XPoint, Me.YAxisPoint(SysAVGPoint(CordinarySYS + 1)))
+                            oG.DrawLine(oPen, k + Me.PointSize2, Me.YAxisPoint(y1), k + Me.XPoint, Me.YAxisPoint(y2))
                         End If
                     End If
                 Next
@@ -542,14 +542,15 @@ Partial Public Class BP_ScatterAVGChart
 
                     If CordinaryDIA < DiaAVGPoint.Count - 1 Then
                         If DiaAVGPoint(CordinaryDIA) > 0 AndAlso DiaAVGPoint(CordinaryDIA + 1) > 0 Then
-                            If DiaAVGPoint(CordinaryDIA) > Me.Yscale_Max Then
+                            Dim y1 As Single = DiaAVGPoint(CordinaryDIA), y2 As Single = DiaAVGPoint(CordinaryDIA + 1)
+                            If y1 > Me.Yscale_Max Then
 
-                                DiaAVGPoint(CordinaryDIA) = Me.Yscale_Max
+                                y1 = Me.Yscale_Max
                             End If
-                            If DiaAVGPoint(CordinaryDIA + 1) > Me.Yscale_Max Then
-                                DiaAVGPoint(CordinaryDIA + 1) = Me.Yscale_Max
+                            If y2 > Me.Yscale_Max Then
+                                y2 = Me.Yscale_Max
                             End If
-                            oG.DrawLine(oPen, m + Me.PointSize2, Me.YAxisPoint(DiaAVGPoint(CordinaryDIA)), m + Me.XPoint, Me.YAxisPoint(DiaAVGPoint(CordinaryDIA + 1)))
+                            oG.DrawLine(oPen, m + Me.PointSize2, Me.YAxisPoint(y1), m + Me.XPoint, Me.YAxisPoint(y2))
                         End If
                     End If
 

@@ -105,6 +105,17 @@ Public Class ScatterChartTests
         Assert.True(Near(pic, 54, 410, Color.Green))
         Assert.True(Near(pic, 210, 386, Color.Red))
         Assert.True(Near(pic, 211, 409, Color.Indigo))
+
+        ' An average above the axis top is drawn there as a square, and its tip keeps its value.
+        Dim high As New BP_ScatterAVGChart With {.Width = 270, .Height = 370}
+        high.initializeGraphSheet()
+        high.AddPoint("d1", "08:00", 120, 80)
+        high.AddPoint("d2", "08:00", 130, 85)
+        high.AddAVGPoint(130, 85)
+        high.AddAVGPoint(320, 90)
+        Assert.True(high.DrawGraph())
+        Assert.True(Near(Picture(high), 196, 16, Color.Red))
+        Assert.Equal("320", Hover(high, 200, 20))
     End Sub
 
     <Fact>
