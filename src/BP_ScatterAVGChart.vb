@@ -369,6 +369,10 @@ Partial Public Class BP_ScatterAVGChart
 
             oG.DrawString(YLabel, oAxisTitleFont, oSolidBrush, 3, YTitle_X, oSF)
             Xscale_Max = DrawPoint.Count
+            ' With no blood-pressure readings, the heart-rate readings' days make the columns.
+            If Xscale_Max = 0 Then
+                Xscale_Max = DrawPoint_HeartBeat.Count
+            End If
             ' 1. Check the maximum of Y
             Debug.Print(Yscale_Max)
             ' The scale must be settled before XPoint, YPoint and every YAxisPoint call below that

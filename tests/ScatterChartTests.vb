@@ -163,6 +163,16 @@ Public Class ScatterChartTests
         Assert.True(Near(pic, 148, 235, Color.DarkBlue))
         ' Blood-pressure readings are not drawn in this mode.
         Assert.Equal(0, Count(pic, 51, 21, 218, 200, Color.Blue))
+
+        ' With heart-rate readings alone, their days make the columns.
+        Dim alone As New BP_ScatterAVGChart With {.Width = 270, .Height = 370, .Draw_normal_AVG_type = 3}
+        alone.initializeGraphSheet()
+        alone.AddPoint_HeartBeat("d1", "08:00", 70)
+        alone.AddPoint_HeartBeat("d2", "08:00", 95)
+        alone.Add_HeartBeatPoint_AVG_Point(70)
+        alone.Add_HeartBeatPoint_AVG_Point(95)
+        Assert.True(alone.DrawGraph())
+        Assert.True(Near(Picture(alone), 100, 250, Color.LightSeaGreen))
     End Sub
 
     <Fact>
