@@ -74,8 +74,6 @@ Public Class BG_RangeAVGChart
     Public Function clearData() As Boolean
         ' Resetting to zero lets the next unfixed scale depend only on points added after this.
         Yscale_Max = 0
-        ' HPoint is emptied only here, so hover entries from earlier draws remain until this is
-        ' called.
         HPoint.Clear()
         DataList.Clear()
         oG.Clear(PicColor)
@@ -121,6 +119,8 @@ Public Class BG_RangeAVGChart
 
         Try
             Dim txt As String
+            ' The tips of the last draw go with its picture.
+            HPoint.Clear()
             PictureMain.BackColor = PicColor
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)

@@ -299,6 +299,9 @@ Public Class BG_ScatterAVGChart
         ' legend and the axis top change the margins and Yscale_Max for this call only.
         Dim savedUBoundary As Single = UBoundary, savedDBoundary As Single = DBoundary, savedYscale_Max As UInt16 = Yscale_Max
         Try
+            ' The tips of the last draw go with its picture.
+            HPoint.Clear()
+            HPoint_AVG.Clear()
             PictureMain.BackColor = PicColor
             oSolidBrush.Color = PicColor
             oG.FillRectangle(oSolidBrush, 0, 0, PictureMain.Width, PictureMain.Height)
@@ -933,8 +936,8 @@ Public Class BG_ScatterAVGChart
     ''' <remarks></remarks>
     Private Sub PictureMain_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureMain.MouseMove
         Dim CursorPosition As New Point(e.X, e.Y)
-        ' Reading labels take priority over average labels on the same pixel. Neither table is
-        ' emptied except by clearData.
+        ' Reading labels take priority over average labels on the same pixel. Both tables are
+        ' emptied by DrawGraph and clearData.
         If HPoint.Contains(CursorPosition) Then
             Label1.Text = HPoint.Item(CursorPosition).ToString
             Label1.Location = New Point(MouseLabelX(e.X, Label1.Width), e.Y + 26)
@@ -1156,8 +1159,8 @@ Public Class BG_ScatterAVGChart
     Dim Draw_Avg_Line_Point4 As New Dictionary(Of String, List(Of PointData))
 
     ''' <summary>
-    ''' Keys are pixel Points and values are hover text. Only clearData empties this table and
-    ''' HPoint_AVG.
+    ''' Keys are pixel Points and values are hover text. DrawGraph and clearData empty this table
+    ''' and HPoint_AVG.
     ''' </summary>
     Dim HPoint As New Hashtable
     Dim AVGPoint, AVGPoint_Temp As New List(Of Single)

@@ -107,6 +107,8 @@ Partial Public Class BP_RangeAVGChart
         ' The title and the axis top change these for this call only, so each call lays out alike.
         Dim savedUBoundary As Single = UBoundary, savedYscale_Max As UInt16 = Yscale_Max
         Try
+            ' The tips of the last draw go with its picture.
+            HPoint.Clear()
             PictureMain.BackColor = PicColor
             'Define Canvas
             oSolidBrush.Color = PicColor
@@ -399,7 +401,7 @@ Partial Public Class BP_RangeAVGChart
     ''' <summary>
     ''' Registers every pixel of a bar as a Point key holding its tooltip text. The first text
     ''' stored for a pixel is kept, so where bars overlap the systolic text wins because it is added
-    ''' first. Entries stay until clearData.
+    ''' first. Entries stay until the next DrawGraph or clearData.
     ''' </summary>
     Private Sub AddHashTable(ByVal x As Single, ByVal y As Single, ByVal h As Single, ByVal str As String)
         For i As UInt16 = 0 To RangeBarSize * 2 - 1

@@ -86,8 +86,8 @@ Partial Public Class BP_ScatterAVGChart
     Dim DrawPoint_HeartBeat As New Dictionary(Of String, List(Of HeartBeatPointData))
 
     ''' <summary>
-    ''' Maps single pixels to tooltip text for individual readings. Only clearData empties it;
-    ''' DrawGraph only adds to it.
+    ''' Maps single pixels to tooltip text for individual readings. DrawGraph and clearData empty
+    ''' it.
     ''' </summary>
     Dim HPoint As New Hashtable
 
@@ -290,6 +290,9 @@ Partial Public Class BP_ScatterAVGChart
         Dim savedYscale_Max As UShort = Yscale_Max, savedYUnitLabel As UShort = YUnitLabel
         Try
 
+            ' The tips of the last draw go with its picture.
+            Me.HPoint.Clear()
+            Me.HPoint_AVG.Clear()
             Me.PictureMain.BackColor = PicColor
 
             Me.oSolidBrush.Color = Me.PicColor
