@@ -76,9 +76,13 @@ Public Class BG_RangeAVGChart
         Yscale_Max = 0
         HPoint.Clear()
         DataList.Clear()
-        oG.Clear(PicColor)
-        oG.Flush()
+        ' Before initializeChart there is no picture to clear.
+        If Not IsNothing(oG) Then
+            oG.Clear(PicColor)
+            oG.Flush()
+        End If
         Me.Invalidate()
+        Return True
     End Function
 
     ' ------------------------------------------------------------------------------------------------
@@ -88,8 +92,8 @@ Public Class BG_RangeAVGChart
     Public Function initializeChart() As Boolean
 
         Try
-            ' The bitmap is sized to the control at this moment. clearData and DrawGraph use oG,
-            ' so this must run first.
+            ' The bitmap is sized to the control at this moment. DrawGraph uses oG, so this must
+            ' run first.
             oGraph = New System.Drawing.Bitmap(Me.Width, Me.Height, Drawing.Imaging.PixelFormat.Format32bppArgb)
             oG = System.Drawing.Graphics.FromImage(oGraph)
             oPen = New System.Drawing.Pen(System.Drawing.Color.Black)

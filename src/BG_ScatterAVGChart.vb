@@ -25,8 +25,7 @@ Public Class BG_ScatterAVGChart
     ''' <remarks></remarks>
     Public Function clearData() As Boolean
         ' Yscale_Max returns to 0 so that the next round of Add* calls works out the Y range from
-        ' the new data alone. This method uses oG, so initializeGraphSheet must have run first;
-        ' otherwise it throws, since nothing here catches the error.
+        ' the new data alone. Before initializeGraphSheet there is no picture to clear.
         Yscale_Max = 0
         DrawPoint.Clear()
         Draw_Avg_Line_Point1.Clear()
@@ -36,11 +35,14 @@ Public Class BG_ScatterAVGChart
         HPoint.Clear()
         AVGPoint.Clear()
         HPoint_AVG.Clear()
-        oG.Clear(PicColor)
-        oG.Flush()
+        If Not IsNothing(oG) Then
+            oG.Clear(PicColor)
+            oG.Flush()
+        End If
         MaxGluPoint.Clear()
         minGluPoint.Clear()
         Me.Invalidate()
+        Return True
     End Function
     ''' <summary>
     ''' 初始化作图板

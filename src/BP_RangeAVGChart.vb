@@ -75,10 +75,14 @@ Partial Public Class BP_RangeAVGChart
         HPoint.Clear()
         'Clear List Object
         PDataList.Clear()
-        ' Clears only the bitmap. The picture stays blank until DrawGraph runs again.
-        oG.Clear(PicColor)
-        oG.Flush()
+        ' Clears only the bitmap, if initializeChart made one. The picture stays blank until
+        ' DrawGraph runs again.
+        If Not IsNothing(oG) Then
+            oG.Clear(PicColor)
+            oG.Flush()
+        End If
         Me.Invalidate()
+        Return True
     End Function
     Public Function initializeChart() As Boolean
         Try

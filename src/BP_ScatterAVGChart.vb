@@ -121,10 +121,12 @@ Partial Public Class BP_ScatterAVGChart
         Me.SysAVGPoint.Clear()
         Me.DiaAVGPoint.Clear()
         Me.HPoint_AVG.Clear()
-        ' Uses the Graphics created by initializeGraphSheet, so that method must run first.
+        ' Uses the Graphics created by initializeGraphSheet, when that method has run.
         ' Yscale_Max is reset so the next points set a fresh maximum.
-        Me.oG.Clear(PicColor)
-        Me.oG.Flush()
+        If Not IsNothing(Me.oG) Then
+            Me.oG.Clear(PicColor)
+            Me.oG.Flush()
+        End If
         Me.DrawPoint_HeartBeat.Clear()
         Me.SysMaxPoint.Clear()
         Me.SysMinPoint.Clear()
@@ -135,6 +137,7 @@ Partial Public Class BP_ScatterAVGChart
         Me.HeartBeat_Max_Point.Clear()
         Me.HeartBeat_Min_Point.Clear()
         Me.Invalidate()
+        Return True
 
     End Function
 
