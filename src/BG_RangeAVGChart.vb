@@ -158,7 +158,7 @@ Public Class BG_RangeAVGChart
             Dim LabelOFont As New System.Drawing.Font("Arial", 10, System.Drawing.FontStyle.Bold)
             Dim StringPos As Single
             StringPos = CSng((PictureMain.Width - (LBoundary + RBoundary)) / 2) + LBoundary
-            StringPos = StringPos - (oG.MeasureString(XLabel, oFont).Width / 2)
+            StringPos = StringPos - (oG.MeasureString(XLabel, LabelOFont).Width / 2)
             oSolidBrush.Color = UnitTitleColor
 
             If ShowLegend Then
@@ -168,7 +168,7 @@ Public Class BG_RangeAVGChart
             End If
 
             StringPos = CSng((PictureMain.Height - (UBoundary + DBoundary)) / 2) + UBoundary
-            StringPos = StringPos - (oG.MeasureString(YLabel, oFont).Width / 2)
+            StringPos = StringPos - (oG.MeasureString(YLabel, LabelOFont).Width / 2)
             Dim yStrFormat As New StringFormat
             yStrFormat.FormatFlags = StringFormatFlags.DirectionVertical
             oG.DrawString(YLabel, LabelOFont, oSolidBrush, 3, StringPos, yStrFormat)

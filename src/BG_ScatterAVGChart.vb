@@ -370,7 +370,7 @@ Public Class BG_ScatterAVGChart
             fontYtile = New Font("Arial", 10, FontStyle.Bold)
 
             we = ((PictureMain.Width - (LBoundary + RBoundary)) / 2) + LBoundary
-            we = we - oG.MeasureString(XLabel, oFont).Width / 2
+            we = we - oG.MeasureString(XLabel, fontYtile).Width / 2
             oSolidBrush.Color = UnitTitleColor
             If ShowLegend Then
                 oG.DrawString(XLabel, fontYtile, oSolidBrush, we, YAxisPoint(0) + 30)
@@ -380,7 +380,7 @@ Public Class BG_ScatterAVGChart
 
             If YLabel_horizontal = False Then
                 we = ((PictureMain.Height - (UBoundary + DBoundary)) / 2) + UBoundary
-                we = we - oG.MeasureString(YLabel, oFont).Width / 2
+                we = we - oG.MeasureString(YLabel, fontYtile).Width / 2
                 Dim s As StringFormat = New StringFormat
                 s.FormatFlags = StringFormatFlags.DirectionVertical
                 oG.DrawString(YLabel, fontYtile, oSolidBrush, 3, we, s)

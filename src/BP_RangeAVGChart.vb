@@ -149,7 +149,7 @@ Partial Public Class BP_RangeAVGChart
             Dim sWidth, sHeight, xAxis, yAxis As Single
             'Determine Horizontal Unit
             xAxis = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
-            sWidth = oG.MeasureString(XLabel, oFont).Width
+            sWidth = oG.MeasureString(XLabel, oFont1).Width
             'Determine Location of horizontal unit caption
             xAxis = xAxis - sWidth / 2
             'Show the string
@@ -165,7 +165,7 @@ Partial Public Class BP_RangeAVGChart
             'Determine Vertical Unit
             yAxis = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
             ' The caption is drawn vertically, so its measured width becomes its height on screen.
-            sHeight = oG.MeasureString(YLabel, oFont).Width
+            sHeight = oG.MeasureString(YLabel, oFont1).Width
             'Determine Location of vertical unit caption
             yAxis = yAxis - sHeight / 2
             'Show the string

@@ -356,7 +356,7 @@ Partial Public Class BP_ScatterAVGChart
             oG.FillRectangle(oSolidBrush, LBoundary, UBoundary, PictureMain.Width - (LBoundary + RBoundary), PictureMain.Height - (UBoundary + DBoundary))
             Dim oAxisTitleFont As New Drawing.Font("Arial", 10, FontStyle.Bold)
             Dim XTitle_X As Single = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
-            XTitle_X -= oG.MeasureString(XLabel, oFont).Width / 2
+            XTitle_X -= oG.MeasureString(XLabel, oAxisTitleFont).Width / 2
             oSolidBrush.Color = UnitTitleColor
 
 
@@ -369,7 +369,7 @@ Partial Public Class BP_ScatterAVGChart
             End If
 
             Dim YTitle_X As Single = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
-            YTitle_X -= oG.MeasureString(YLabel, oFont).Width / 2
+            YTitle_X -= oG.MeasureString(YLabel, oAxisTitleFont).Width / 2
             Dim oSF As New StringFormat()
             oSF.FormatFlags = StringFormatFlags.DirectionVertical
 
