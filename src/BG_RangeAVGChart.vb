@@ -145,6 +145,7 @@ Public Class BG_RangeAVGChart
                 Dim strposY As Single = CSng(tsize.Height)
                 strposY = CSng(TitleHeight / 2 - (strposY / 2))
                 oG.DrawString(Title, TitleOFont, oSolidBrush, strposX, strposY)
+                TitleOFont.Dispose()
             End If
 
             If ShowBorder Then
@@ -172,6 +173,8 @@ Public Class BG_RangeAVGChart
             Dim yStrFormat As New StringFormat
             yStrFormat.FormatFlags = StringFormatFlags.DirectionVertical
             oG.DrawString(YLabel, LabelOFont, oSolidBrush, 3, StringPos, yStrFormat)
+            LabelOFont.Dispose()
+            yStrFormat.Dispose()
 
 
             Xscale_Max = CUShort(DataList.Count)

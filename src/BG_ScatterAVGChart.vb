@@ -327,6 +327,7 @@ Public Class BG_ScatterAVGChart
                 fh = oG.MeasureString(Title, fontTitle).Height
                 fh = (TitleHeight / 2) - (fh / 2)
                 oG.DrawString(Title, fontTitle, oSolidBrush, fw, fh)
+                fontTitle.Dispose()
             End If
 
             If ShowLegend Then
@@ -353,6 +354,7 @@ Public Class BG_ScatterAVGChart
 
                 oSolidBrush.Color = Color.Black
                 oG.DrawString(BGAVGLegend, fontBGreadlegend, oSolidBrush, LBoundary + 118, PictureMain.Height - i - 4)
+                fontBGreadlegend.Dispose()
 
             End If
 
@@ -384,13 +386,16 @@ Public Class BG_ScatterAVGChart
                 Dim s As StringFormat = New StringFormat
                 s.FormatFlags = StringFormatFlags.DirectionVertical
                 oG.DrawString(YLabel, fontYtile, oSolidBrush, 3, we, s)
+                s.Dispose()
             Else
                 If YLabel_horizontal = True Then
                     we = ((0 - LBoundary) / 2) + (Label1.Width / 2)
                     Dim s As StringFormat = New StringFormat
                     oG.DrawString(YLabel, fontYtile, oSolidBrush, we, UBoundary - 20, s)
+                    s.Dispose()
                 End If
             End If
+            fontYtile.Dispose()
 
             ' One slot per distinct key. With no points added this is 0, and XPoint below becomes
             ' infinite.

@@ -134,6 +134,7 @@ Partial Public Class BP_RangeAVGChart
                 tHeight = oG.MeasureString(Title, oFont2).Height
                 tYAxis = TitleHeight / 2 - tHeight / 2
                 oG.DrawString(Title, oFont2, oSolidBrush, tXAxis, tYAxis)
+                oFont2.Dispose()
             End If
             'Paint Border
             If ShowBorder = True Then
@@ -172,6 +173,8 @@ Partial Public Class BP_RangeAVGChart
             Dim format As New Drawing.StringFormat()
             format.FormatFlags = StringFormatFlags.DirectionVertical
             oG.DrawString(YLabel, oFont1, oSolidBrush, 3, yAxis, format)
+            oFont1.Dispose()
+            format.Dispose()
 
             Xscale_Max = PDataList.Count
             Yscale_Max = MaxY(Yscale_Max)

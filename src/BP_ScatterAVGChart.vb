@@ -314,6 +314,7 @@ Partial Public Class BP_ScatterAVGChart
                 Dim Oic_Title_Y As Single = Me.oG.MeasureString(Me.Title, oTitleFont).Height
                 Oic_Title_Y = Me.TitleHeight / 2 - Oic_Title_Y / 2
                 oG.DrawString(Me.Title, oTitleFont, oSolidBrush, Oic_Title_X, Oic_Title_Y)
+                oTitleFont.Dispose()
             End If
 
             If ShowLegend = True Then
@@ -343,6 +344,7 @@ Partial Public Class BP_ScatterAVGChart
                 oG.FillRectangle(oSolidBrush, LBoundary + 157, PictureMain.Height - LegendBoundary + 23, PointSize2 * 2, PointSize2 * 2)
                 oSolidBrush.Color = Color.Black
                 oG.DrawString(Me.DiaAVGLegend, oLegendFont, Me.oSolidBrush, Me.LBoundary + 168, Me.PictureMain.Height - LegendBoundary + 18)
+                oLegendFont.Dispose()
 
             End If
 
@@ -374,6 +376,8 @@ Partial Public Class BP_ScatterAVGChart
             oSF.FormatFlags = StringFormatFlags.DirectionVertical
 
             oG.DrawString(YLabel, oAxisTitleFont, oSolidBrush, 3, YTitle_X, oSF)
+            oAxisTitleFont.Dispose()
+            oSF.Dispose()
             Xscale_Max = DrawPoint.Count
             ' With no blood-pressure readings, the heart-rate readings' days make the columns.
             If Xscale_Max = 0 Then
