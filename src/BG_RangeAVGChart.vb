@@ -136,14 +136,10 @@ Public Class BG_RangeAVGChart
                 ' depends on this value.
                 UBoundary += TitleHeight
                 oSolidBrush.Color = TitleFontColor
-                Dim TitleOFont As New System.Drawing.Font("Arial", CSng(TitleFontSize), FontStyle.Bold)
-                Dim tsize As SizeF
-                tsize = oG.MeasureString(Title, TitleOFont)
-                Dim strposX As Single = CSng(tsize.Width)
-                strposX = CSng(PictureMain.Width / 2 - (strposX / 2))
-                tsize = oG.MeasureString(Title, TitleOFont)
-                Dim strposY As Single = CSng(tsize.Height)
-                strposY = CSng(TitleHeight / 2 - (strposY / 2))
+                Dim TitleOFont As New System.Drawing.Font("Arial", TitleFontSize, FontStyle.Bold)
+                Dim tsize As SizeF = oG.MeasureString(Title, TitleOFont)
+                Dim strposX As Single = CSng(PictureMain.Width / 2 - (tsize.Width / 2))
+                Dim strposY As Single = CSng(TitleHeight / 2 - (tsize.Height / 2))
                 oG.DrawString(Title, TitleOFont, oSolidBrush, strposX, strposY)
                 TitleOFont.Dispose()
             End If
@@ -158,17 +154,17 @@ Public Class BG_RangeAVGChart
 
             Dim LabelOFont As New System.Drawing.Font("Arial", 10, System.Drawing.FontStyle.Bold)
             Dim StringPos As Single
-            StringPos = CSng((PictureMain.Width - (LBoundary + RBoundary)) / 2) + LBoundary
+            StringPos = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
             StringPos = StringPos - (oG.MeasureString(XLabel, LabelOFont).Width / 2)
             oSolidBrush.Color = UnitTitleColor
 
             If ShowLegend Then
                 oG.DrawString(XLabel, LabelOFont, oSolidBrush, StringPos, YAxisPoint(0) + 30)
             Else
-                oG.DrawString(XLabel, LabelOFont, oSolidBrush, StringPos, CSng(PictureMain.Height - 20))
+                oG.DrawString(XLabel, LabelOFont, oSolidBrush, StringPos, PictureMain.Height - 20)
             End If
 
-            StringPos = CSng((PictureMain.Height - (UBoundary + DBoundary)) / 2) + UBoundary
+            StringPos = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
             StringPos = StringPos - (oG.MeasureString(YLabel, LabelOFont).Width / 2)
             Dim yStrFormat As New StringFormat
             yStrFormat.FormatFlags = StringFormatFlags.DirectionVertical
@@ -182,8 +178,8 @@ Public Class BG_RangeAVGChart
             ' top here, before YPoint and every YAxisPoint call below.
             Yscale_Max = Me.MaxY(Yscale_Max)
 
-            XPoint = CSng((PictureMain.Width - (LBoundary + RBoundary)) / Xscale_Max)
-            YPoint = CSng((PictureMain.Height - (UBoundary + DBoundary)) / Yscale_Max)
+            XPoint = (PictureMain.Width - (LBoundary + RBoundary)) / Xscale_Max
+            YPoint = (PictureMain.Height - (UBoundary + DBoundary)) / Yscale_Max
 
 
             oSolidBrush.Color = TargetColor
@@ -195,14 +191,9 @@ Public Class BG_RangeAVGChart
 
             Dim i As Short
             Dim j As Short
-            Dim maxy As Short
-            Dim labely As Short
-            Dim maxx As Short
-            Dim txtinterval As Single
+            Dim labelWidth As Single
 
-            maxy = CShort(Yscale_Max)
-            labely = CShort(YUnitLabel)
-            For i = 0 To maxy Step labely
+            For i = 0 To Yscale_Max Step YUnitLabel
                 If (YGrid) Then
                     oPen.Color = GridColor
                     oG.DrawLine(oPen, LBoundary, YAxisPoint(i), PictureMain.Width - RBoundary, YAxisPoint(i))
@@ -212,9 +203,8 @@ Public Class BG_RangeAVGChart
                 oG.DrawString(i.ToString.Trim.PadLeft(3), oFont, oSolidBrush, LBoundary - 28, YAxisPoint(i) - 6)
             Next i
 
-            maxx = CShort(Xscale_Max)
             ' Runs Xscale_Max + 1 times, one line per slot edge.
-            For j = 0 To maxx
+            For j = 0 To Xscale_Max
                 If (XGrid) Then
                     oPen.Color = GridColor
                     oG.DrawLine(oPen, j * XPoint + LBoundary, YAxisPoint(Yscale_Max), j * XPoint + LBoundary, YAxisPoint(0))
@@ -225,14 +215,14 @@ Public Class BG_RangeAVGChart
 
             For i = 0 To CShort(DataList.Count - 1)
                 oSolidBrush.Color = LabelColor
-                txtinterval = oG.MeasureString(DataList(i).XLabel, oFont).Width
-                If txtinterval < XPoint Then
-                    oG.DrawString(DataList(i).XLabel, oFont, oSolidBrush, (i + 1) * XPoint + LBoundary - (XPoint / 2) - (txtinterval / 2), YAxisPoint(0) + 6)
+                labelWidth = oG.MeasureString(DataList(i).XLabel, oFont).Width
+                If labelWidth < XPoint Then
+                    oG.DrawString(DataList(i).XLabel, oFont, oSolidBrush, (i + 1) * XPoint + LBoundary - (XPoint / 2) - (labelWidth / 2), YAxisPoint(0) + 6)
                 Else
                     ' A label wider than its slot is drawn only on every n-th entry, where n is
                     ' ceil(width / XPoint). With n = 3, entries 1, 4 and 7 get labels.
-                    If i Mod Math.Ceiling(txtinterval / XPoint) = 1 Then
-                        oG.DrawString(DataList(i).XLabel, oFont, oSolidBrush, (i + 1) * XPoint + LBoundary - (XPoint / 2) - (txtinterval / 2), YAxisPoint(0) + 6)
+                    If i Mod Math.Ceiling(labelWidth / XPoint) = 1 Then
+                        oG.DrawString(DataList(i).XLabel, oFont, oSolidBrush, (i + 1) * XPoint + LBoundary - (XPoint / 2) - (labelWidth / 2), YAxisPoint(0) + 6)
                     End If
                 End If
 
@@ -337,15 +327,13 @@ Public Class BG_RangeAVGChart
     ''' gives 100 and 9 gives 10.
     ''' </summary>
     Private Function MaxY(ByVal y As Single) As UShort
-        Dim ytmp, nstr, nu As UShort
+        Dim ytmp, firstDigit As UShort
         If IfFixMaxY Then
             ytmp = CUShort(600 / MaxyDivInteger)
         Else
-            If Not IfFixMaxY Then
-                ytmp = CUShort(Math.Round(y))
-                nstr = CUShort(CInt(Mid(ytmp.ToString, 1, 1)))
-                ytmp = CUShort(CInt(CInt(nstr + 1) & StrDup(ytmp.ToString.Length - 1, "0")))
-            End If
+            ytmp = CUShort(Math.Round(y))
+            firstDigit = CUShort(Mid(ytmp.ToString, 1, 1))
+            ytmp = CUShort((firstDigit + 1) & StrDup(ytmp.ToString.Length - 1, "0"))
         End If
         Return ytmp
     End Function
@@ -380,12 +368,11 @@ Public Class BG_RangeAVGChart
     End Sub
 
     Private Sub PictureMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureMain.MouseMove
-        Dim tmppoint As Point
-        tmppoint = New Point(e.X, e.Y)
+        Dim tmppoint As New Point(e.X, e.Y)
         ' Only an exact pixel hit on a registered bar shows the tip.
         If HPoint.Contains(tmppoint) Then
             Label1.Text = HPoint.Item(tmppoint).ToString
-            Label1.Location = New Point(CInt(MouseLabelX(CUShort(e.X), CUShort(Label1.Width))), e.Y + 26)
+            Label1.Location = New Point(MouseLabelX(e.X, Label1.Width), e.Y + 26)
             Label1.ForeColor = Color.Black
             Label1.Visible = True
 
