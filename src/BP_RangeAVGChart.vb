@@ -126,15 +126,15 @@ Partial Public Class BP_RangeAVGChart
                 UBoundary += TitleHeight
                 oSolidBrush.Color = TitleFontColor
                 'Show the string
-                Dim oFont2 As New Font("Arial", TitleFontSize, FontStyle.Bold)
+                Dim oTitleFont As New Font("Arial", TitleFontSize, FontStyle.Bold)
                 Dim tWidth, tHeight, tXAxis, tYAxis As Single
-                tWidth = oG.MeasureString(Title, oFont2).Width
+                tWidth = oG.MeasureString(Title, oTitleFont).Width
                 'Determine Location of horizontal unit caption
                 tXAxis = PictureMain.Width / 2 - tWidth / 2
-                tHeight = oG.MeasureString(Title, oFont2).Height
+                tHeight = oG.MeasureString(Title, oTitleFont).Height
                 tYAxis = TitleHeight / 2 - tHeight / 2
-                oG.DrawString(Title, oFont2, oSolidBrush, tXAxis, tYAxis)
-                oFont2.Dispose()
+                oG.DrawString(Title, oTitleFont, oSolidBrush, tXAxis, tYAxis)
+                oTitleFont.Dispose()
             End If
             'Paint Border
             If ShowBorder = True Then
@@ -146,11 +146,11 @@ Partial Public Class BP_RangeAVGChart
             oSolidBrush.Color = ChartColor
             oG.FillRectangle(oSolidBrush, LBoundary, UBoundary, PictureMain.Width - (LBoundary + RBoundary), PictureMain.Height - (UBoundary + DBoundary))
             'Write XY unit description
-            Dim oFont1 As New Font("Arial", 10, FontStyle.Bold)
+            Dim oLabelFont As New Font("Arial", 10, FontStyle.Bold)
             Dim sWidth, sHeight, xAxis, yAxis As Single
             'Determine Horizontal Unit
             xAxis = (PictureMain.Width - (LBoundary + RBoundary)) / 2 + LBoundary
-            sWidth = oG.MeasureString(XLabel, oFont1).Width
+            sWidth = oG.MeasureString(XLabel, oLabelFont).Width
             'Determine Location of horizontal unit caption
             xAxis = xAxis - sWidth / 2
             'Show the string
@@ -158,22 +158,22 @@ Partial Public Class BP_RangeAVGChart
             If ShowLegend Then
                 ' With a legend, the caption sits 30 px below the zero line rather than 20 px
                 ' above the bottom edge.
-                oG.DrawString(XLabel, oFont1, oSolidBrush, xAxis, YAxisPoint(0) + 30)
+                oG.DrawString(XLabel, oLabelFont, oSolidBrush, xAxis, YAxisPoint(0) + 30)
             Else
-                oG.DrawString(XLabel, oFont1, oSolidBrush, xAxis, PictureMain.Height - 20)
+                oG.DrawString(XLabel, oLabelFont, oSolidBrush, xAxis, PictureMain.Height - 20)
             End If
 
             'Determine Vertical Unit
             yAxis = (PictureMain.Height - (UBoundary + DBoundary)) / 2 + UBoundary
             ' The caption is drawn vertically, so its measured width becomes its height on screen.
-            sHeight = oG.MeasureString(YLabel, oFont1).Width
+            sHeight = oG.MeasureString(YLabel, oLabelFont).Width
             'Determine Location of vertical unit caption
             yAxis = yAxis - sHeight / 2
             'Show the string
             Dim format As New Drawing.StringFormat()
             format.FormatFlags = StringFormatFlags.DirectionVertical
-            oG.DrawString(YLabel, oFont1, oSolidBrush, 3, yAxis, format)
-            oFont1.Dispose()
+            oG.DrawString(YLabel, oLabelFont, oSolidBrush, 3, yAxis, format)
+            oLabelFont.Dispose()
             format.Dispose()
 
             Xscale_Max = PDataList.Count
@@ -358,9 +358,7 @@ Partial Public Class BP_RangeAVGChart
     Private Sub PictureMain_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureMain.Click
     End Sub
     Private Sub PictureMain_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureMain.MouseMove
-        Dim pt As New Point
-        pt.X = e.X
-        pt.Y = e.Y
+        Dim pt As New Point(e.X, e.Y)
         ' Lookup is by exact pixel, so the tooltip shows only while the cursor is inside a
         ' registered bar.
         If HPoint.Contains(pt) Then
@@ -382,14 +380,13 @@ Partial Public Class BP_RangeAVGChart
         If IfFixMaxY Then
             'This is for fixed setup
             MaxY = CUShort(300 / MaxyDivInteger)
-        ElseIf Not IfFixMaxY Then
+        Else
             'This is for dynamic setup 
-            Dim y_Value As UInt16, y_First As UInt16 = 0, str_mid As String
+            Dim y_Value As UInt16, y_First As UInt16 = 0
             ' Dynamic scale rounds the largest reading up to the next leading digit. Example: 187
             ' gives first digit 1, so "2" & "00" = 200; 95 gives 100; 9 gives 10; 0 gives 1.
             y_Value = Math.Round(y)
-            str_mid = Mid(y_Value.ToString, 1, 1)
-            y_First = CInt(str_mid)
+            y_First = CInt(Mid(y_Value.ToString, 1, 1))
             MaxY = CInt(CStr(y_First + 1) & StrDup(y_Value.ToString.Length - 1, "0"))
         End If
     End Function
