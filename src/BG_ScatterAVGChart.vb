@@ -83,7 +83,7 @@ Public Class BG_ScatterAVGChart
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub CharBox_XY_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub BG_ScatterAVGChart_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' Until initializeGraphSheet has created oGraph, the placeholder label covers the control
         ' instead of the picture.
         If Not IsNothing(oGraph) Then
@@ -310,7 +310,7 @@ Public Class BG_ScatterAVGChart
 
             Dim rowIndex, XIndex As Short
 
-            Dim we As Single
+            Dim captionPos As Single
             Dim pointWidth As Single
             If ShowTitle Then
                 oSolidBrush.Color = TitleBackColor
@@ -333,27 +333,27 @@ Public Class BG_ScatterAVGChart
             If ShowLegend Then
 
                 ' Draw out the legend
-                Dim i As Short
+                Dim LegendBoundary As Short
                 DBoundary = DBoundary + 40
                 ' The legend row sits 28 px above the bottom edge. Its box is 300 x 22 px, and the
                 ' average marker starts 108 px to the right of the plot's left edge.
-                i = 28 '图例区高度
+                LegendBoundary = 28 '图例区高度
                 oPen.Color = Color.Black
-                oG.DrawRectangle(oPen, LBoundary - 3, PictureMain.Height - i - 6, 300, 22)
+                oG.DrawRectangle(oPen, LBoundary - 3, PictureMain.Height - LegendBoundary - 6, 300, 22)
 
                 oSolidBrush.Color = PointColor
-                oG.FillEllipse(oSolidBrush, LBoundary, PictureMain.Height - i, 8, 8)
+                oG.FillEllipse(oSolidBrush, LBoundary, PictureMain.Height - LegendBoundary, 8, 8)
 
                 Dim fontBGreadlegend As Font
                 fontBGreadlegend = New Font("Arial", 10, FontStyle.Regular)
                 oSolidBrush.Color = Color.Black
-                oG.DrawString(BGLegend, fontBGreadlegend, oSolidBrush, LBoundary + 10, PictureMain.Height - i - 4)
+                oG.DrawString(BGLegend, fontBGreadlegend, oSolidBrush, LBoundary + 10, PictureMain.Height - LegendBoundary - 4)
 
                 oSolidBrush.Color = AVGPointColor
-                oG.FillRectangle(oSolidBrush, LBoundary + 108, PictureMain.Height - i, PointSize2 * 2, PointSize2 * 2)
+                oG.FillRectangle(oSolidBrush, LBoundary + 108, PictureMain.Height - LegendBoundary, PointSize2 * 2, PointSize2 * 2)
 
                 oSolidBrush.Color = Color.Black
-                oG.DrawString(BGAVGLegend, fontBGreadlegend, oSolidBrush, LBoundary + 118, PictureMain.Height - i - 4)
+                oG.DrawString(BGAVGLegend, fontBGreadlegend, oSolidBrush, LBoundary + 118, PictureMain.Height - LegendBoundary - 4)
                 fontBGreadlegend.Dispose()
 
             End If
@@ -368,34 +368,34 @@ Public Class BG_ScatterAVGChart
             ' inside this rectangle.
             oG.FillRectangle(oSolidBrush, LBoundary, UBoundary, PictureMain.Width - (LBoundary + RBoundary), PictureMain.Height - (UBoundary + DBoundary))
 
-            Dim fontYtile As Font
-            fontYtile = New Font("Arial", 10, FontStyle.Bold)
+            Dim fontAxisTitle As Font
+            fontAxisTitle = New Font("Arial", 10, FontStyle.Bold)
 
-            we = ((PictureMain.Width - (LBoundary + RBoundary)) / 2) + LBoundary
-            we = we - oG.MeasureString(XLabel, fontYtile).Width / 2
+            captionPos = ((PictureMain.Width - (LBoundary + RBoundary)) / 2) + LBoundary
+            captionPos = captionPos - oG.MeasureString(XLabel, fontAxisTitle).Width / 2
             oSolidBrush.Color = UnitTitleColor
             If ShowLegend Then
-                oG.DrawString(XLabel, fontYtile, oSolidBrush, we, YAxisPoint(0) + 30)
+                oG.DrawString(XLabel, fontAxisTitle, oSolidBrush, captionPos, YAxisPoint(0) + 30)
             Else
-                oG.DrawString(XLabel, fontYtile, oSolidBrush, we, PictureMain.Height - 20)
+                oG.DrawString(XLabel, fontAxisTitle, oSolidBrush, captionPos, PictureMain.Height - 20)
             End If
 
             If YLabel_horizontal = False Then
-                we = ((PictureMain.Height - (UBoundary + DBoundary)) / 2) + UBoundary
-                we = we - oG.MeasureString(YLabel, fontYtile).Width / 2
+                captionPos = ((PictureMain.Height - (UBoundary + DBoundary)) / 2) + UBoundary
+                captionPos = captionPos - oG.MeasureString(YLabel, fontAxisTitle).Width / 2
                 Dim s As StringFormat = New StringFormat
                 s.FormatFlags = StringFormatFlags.DirectionVertical
-                oG.DrawString(YLabel, fontYtile, oSolidBrush, 3, we, s)
+                oG.DrawString(YLabel, fontAxisTitle, oSolidBrush, 3, captionPos, s)
                 s.Dispose()
             Else
                 If YLabel_horizontal = True Then
-                    we = ((0 - LBoundary) / 2) + (Label1.Width / 2)
+                    captionPos = ((0 - LBoundary) / 2) + (Label1.Width / 2)
                     Dim s As StringFormat = New StringFormat
-                    oG.DrawString(YLabel, fontYtile, oSolidBrush, we, UBoundary - 20, s)
+                    oG.DrawString(YLabel, fontAxisTitle, oSolidBrush, captionPos, UBoundary - 20, s)
                     s.Dispose()
                 End If
             End If
-            fontYtile.Dispose()
+            fontAxisTitle.Dispose()
 
             ' One slot per distinct key. With no points added this is 0, and XPoint below becomes
             ' infinite.
@@ -512,8 +512,6 @@ Public Class BG_ScatterAVGChart
                     If Draw_normal_GLU_type = 1 Then
                         PointSize = 2
                         For index2 As UInt16 = 1 To Draw_Avg_Line_Point1(key).Count
-                            Dim x3 As Single
-                            x3 = (LBoundary + (XPoint * index2) + (XPoint / 2)) - PointSize2
                             If Draw_Avg_Line_Point1(key).Item(index2 - 1).MValue > 0 Then
                                 Select Case Draw_Avg_Line_Point1(key).Item(index2 - 1).MValue > Yscale_Max
                                     Case True
@@ -568,8 +566,6 @@ Public Class BG_ScatterAVGChart
                     If Draw_normal_GLU_type = 1 Then
                         PointSize = 2
                         For index2 As UInt16 = 1 To Draw_Avg_Line_Point2(key).Count
-                            Dim x3 As Single
-                            x3 = (LBoundary + (XPoint * index2) + (XPoint / 2)) - PointSize2
                             If Draw_Avg_Line_Point2(key).Item(index2 - 1).MValue > 0 Then
                                 Select Case Draw_Avg_Line_Point2(key).Item(index2 - 1).MValue > Yscale_Max
                                     Case True
@@ -618,8 +614,6 @@ Public Class BG_ScatterAVGChart
                     If Draw_normal_GLU_type = 1 Then
                         PointSize = 2
                         For index2 As UInt16 = 1 To Draw_Avg_Line_Point2(key).Count
-                            Dim x3 As Single
-                            x3 = (LBoundary + (XPoint * index2) + (XPoint / 2)) - PointSize2
                             If Draw_Avg_Line_Point2(key).Item(index2 - 1).MValue > 0 Then
                                 Select Case Draw_Avg_Line_Point2(key).Item(index2 - 1).MValue > Yscale_Max
                                     Case True
@@ -668,8 +662,6 @@ Public Class BG_ScatterAVGChart
                     If Draw_normal_GLU_type = 1 Then
                         PointSize = 2
                         For index2 As UInt16 = 1 To Draw_Avg_Line_Point3(key).Count
-                            Dim x3 As Single
-                            x3 = (LBoundary + (XPoint * index2) + (XPoint / 2)) - PointSize2
                             If Draw_Avg_Line_Point3(key).Item(index2 - 1).MValue > 0 Then
                                 Select Case Draw_Avg_Line_Point3(key).Item(index2 - 1).MValue > Yscale_Max
                                     Case True
@@ -718,8 +710,6 @@ Public Class BG_ScatterAVGChart
                     If Draw_normal_GLU_type = 1 Then
                         PointSize = 2
                         For index2 As UInt16 = 1 To Draw_Avg_Line_Point4(key).Count
-                            Dim x3 As Single
-                            x3 = (LBoundary + (XPoint * index2) + (XPoint / 2)) - PointSize2
                             If Draw_Avg_Line_Point4(key).Item(index2 - 1).MValue > 0 Then
                                 Select Case Draw_Avg_Line_Point4(key).Item(index2 - 1).MValue > Yscale_Max
                                     Case True
@@ -761,7 +751,6 @@ Public Class BG_ScatterAVGChart
             'Draw AVG Point
             If Draw_normal_GLU_type = 1 Then
                 oPen.Width = 1
-                oPen.Color = Color.Red
                 oPen.Color = Color.Red
                 ' Average markers in mode 1: one red square of side 2 * PointSize2, centred in
                 ' each slot, with a line joining neighbouring squares.
@@ -840,7 +829,7 @@ Public Class BG_ScatterAVGChart
                     oPen.Color = Color.Green
                     oG.DrawLine(oPen, x2, YAxisPoint(AVGPoint.Item(iAVG)) - PointSize + 3, x2, YAxisPoint(minGluPoint.Item(iAVG)))
 
-                    oG.DrawString(minGluPoint.Item(iAVG), oFont, oSolidBrush_Min, x2 - (PointSize2 * 3), YAxisPoint(minGluPoint.Item(iAVG) - 0))
+                    oG.DrawString(minGluPoint.Item(iAVG), oFont, oSolidBrush_Min, x2 - (PointSize2 * 3), YAxisPoint(minGluPoint.Item(iAVG)))
 
                     If AVGPoint.Item(iAVG) > 0 Then
                         oSolidBrush.Color = Color.Blue
@@ -853,10 +842,6 @@ Public Class BG_ScatterAVGChart
                         oG.DrawString(Math.Round(AVGPoint.Item(iAVG)), oFont, oSolidBrush_AVG, x2 + (PointSize2 * 2), YAxisPoint(AVGPoint.Item(iAVG) + (PointSize2 * 2)))
                     End If
                     oPen.Color = AVGPointColor
-                    If iAVG < AVGPoint.Count - 1 Then
-                        If AVGPoint.Item(iAVG) > 0 AndAlso AVGPoint.Item(iAVG + 1) > 0 Then
-                        End If
-                    End If
                 Next
             End If
 
@@ -880,20 +865,18 @@ Public Class BG_ScatterAVGChart
             MaxY = 600 / Me.MaxyDivInteger
             Me.YUnitLabel = 50 / Me.MaxyDivInteger
         Else
-            If Me.IfFixMaxY = False Then
-                ' Auto mode snaps to three scales: under 200 gives 200 with step 20, under 400
-                ' gives 400 with step 25, and anything higher gives 600 with step 50. Values above
-                ' 600 are pinned to the top.
-                If y < 200 Then
-                    MaxY = 200
-                    Me.YUnitLabel = 20
-                ElseIf y >= 200 And y < 400 Then
-                    MaxY = 400
-                    Me.YUnitLabel = 25
-                Else
-                    MaxY = 600
-                    Me.YUnitLabel = 50
-                End If
+            ' Auto mode snaps to three scales: under 200 gives 200 with step 20, under 400
+            ' gives 400 with step 25, and anything higher gives 600 with step 50. Values above
+            ' 600 are pinned to the top.
+            If y < 200 Then
+                MaxY = 200
+                Me.YUnitLabel = 20
+            ElseIf y >= 200 And y < 400 Then
+                MaxY = 400
+                Me.YUnitLabel = 25
+            Else
+                MaxY = 600
+                Me.YUnitLabel = 50
             End If
         End If
     End Function
@@ -987,7 +970,7 @@ Public Class BG_ScatterAVGChart
 
 #Region " Base "
 
-    Private Sub UserControl1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub BG_ScatterAVGChart_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
     End Sub
     ''' <summary>
