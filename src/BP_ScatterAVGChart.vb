@@ -170,7 +170,7 @@ Partial Public Class BP_ScatterAVGChart
         Return True
     End Function
 
-    Private Sub CharBox_XY_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub BP_ScatterAVGChart_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' The bitmap appears only once initializeGraphSheet has created it; before that the label
         ' fills the control.
         If IsNothing(oGraph) = False Then
@@ -182,7 +182,7 @@ Partial Public Class BP_ScatterAVGChart
             lblDesc.Top = 0
             lblDesc.Width = Me.Width
             lblDesc.Height = Me.Height
-            lblDesc.Text = "BP_ScatterAVGChart Control - " & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "Not Initialized (or) No graph to display"
+            lblDesc.Text = "BP_ScatterAVGChart Control - " & vbCrLf & vbCrLf & "Not Initialized (or) No graph to display"
             lblDesc.TextAlign = ContentAlignment.MiddleCenter
             lblDesc.Visible = True
         End If
@@ -307,13 +307,13 @@ Partial Public Class BP_ScatterAVGChart
                 Me.UBoundary += Me.TitleHeight
                 oSolidBrush.Color = Me.TitleFontColor
                 Dim oTitleFont As New Drawing.Font("Arial", TitleFontSize, FontStyle.Bold)
-                Dim Oic_Title_X As Single = Me.oG.MeasureString(Me.Title, oTitleFont).Width
+                Dim TitleX As Single = Me.oG.MeasureString(Me.Title, oTitleFont).Width
                 ' Centres the title horizontally across the full width and vertically within the
                 ' title bar.
-                Oic_Title_X = Me.PictureMain.Width / 2 - Oic_Title_X / 2
-                Dim Oic_Title_Y As Single = Me.oG.MeasureString(Me.Title, oTitleFont).Height
-                Oic_Title_Y = Me.TitleHeight / 2 - Oic_Title_Y / 2
-                oG.DrawString(Me.Title, oTitleFont, oSolidBrush, Oic_Title_X, Oic_Title_Y)
+                TitleX = Me.PictureMain.Width / 2 - TitleX / 2
+                Dim TitleY As Single = Me.oG.MeasureString(Me.Title, oTitleFont).Height
+                TitleY = Me.TitleHeight / 2 - TitleY / 2
+                oG.DrawString(Me.Title, oTitleFont, oSolidBrush, TitleX, TitleY)
                 oTitleFont.Dispose()
             End If
 
@@ -336,7 +336,7 @@ Partial Public Class BP_ScatterAVGChart
 
                 '' Draw AVG Legend
                 oSolidBrush.Color = Me.Sys_AVGPointColor
-                oG.FillPolygon(oSolidBrush, getPointArry2(LBoundary + 160, PictureMain.Height - LegendBoundary + 4))
+                oG.FillPolygon(oSolidBrush, getPointArry_diamond(LBoundary + 160 - PointSize2, PictureMain.Height - LegendBoundary + 4, PointSize2))
                 oSolidBrush.Color = Color.Black
                 oG.DrawString(Me.SysAVGLegend, oLegendFont, Me.oSolidBrush, Me.LBoundary + 168, Me.PictureMain.Height - LegendBoundary - 4)
 
@@ -383,7 +383,6 @@ Partial Public Class BP_ScatterAVGChart
             If Xscale_Max = 0 Then
                 Xscale_Max = DrawPoint_HeartBeat.Count
             End If
-            ' 1. Check the maximum of Y
             Debug.Print(Yscale_Max)
             ' The scale must be settled before XPoint, YPoint and every YAxisPoint call below that
             ' uses a nonzero value.
@@ -436,11 +435,9 @@ Partial Public Class BP_ScatterAVGChart
                 oG.DrawLine(oPen, l * Me.XPoint + Me.LBoundary, Me.YAxisPoint(0), l * Me.XPoint + Me.LBoundary, Me.PictureMain.Height - (Me.DBoundary - 3))
             Next
 
-            Dim keys = DrawPoint.Keys()
-
             i = 1
 
-            For Each key As String In keys
+            For Each key As String In DrawPoint.Keys
                 oSolidBrush.Color = Me.LabelColor
                 Dim labelwidth = oG.MeasureString(key, oFont).Width
 
@@ -470,28 +467,28 @@ Partial Public Class BP_ScatterAVGChart
                         If DrawPoint(key)(p - 1).SysValue > 0 AndAlso DrawPoint(key)(p - 1).DiaValue > 0 Then
 
                             Me.oSolidBrush.Color = Me.Sys_PointColor
-                            Dim g As String
-                            g = DrawPoint(key)(p - 1).MDate + " " + DrawPoint(key)(p - 1).SysValue.ToString()
+                            Dim sysTip As String
+                            sysTip = DrawPoint(key)(p - 1).MDate + " " + DrawPoint(key)(p - 1).SysValue.ToString()
 
                             ' Values above the axis maximum are pinned to the top edge so the
                             ' marker stays inside the plot area.
                             If DrawPoint(key)(p - 1).SysValue > Me.Yscale_Max Then
-                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(Me.Yscale_Max) - Me.PointSize, g)
+                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(Me.Yscale_Max) - Me.PointSize, sysTip)
                                 oG.FillEllipse(Me.oSolidBrush, Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(Me.Yscale_Max) - Me.PointSize, Me.PointSize * 4, Me.PointSize * 4)
                             Else
-                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint(key)(p - 1).SysValue) - Me.PointSize, g)
+                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint(key)(p - 1).SysValue) - Me.PointSize, sysTip)
                                 oG.FillEllipse(Me.oSolidBrush, Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint(key)(p - 1).SysValue) - Me.PointSize, Me.PointSize * 4, Me.PointSize * 4)
                             End If
 
                             Me.oSolidBrush.Color = Me.Dia_PointColor
-                            Dim y = DrawPoint(key)(p - 1).MDate + " " + DrawPoint(key)(p - 1).DiaValue.ToString()
+                            Dim diaTip = DrawPoint(key)(p - 1).MDate + " " + DrawPoint(key)(p - 1).DiaValue.ToString()
                             If DrawPoint(key)(p - 1).DiaValue > Me.Yscale_Max Then
-                                oG.FillPolygon(oSolidBrush, Me.getPointArry_3(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)), Me.YAxisPoint(Me.Yscale_Max), Me.PointSize * 4))
-                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(Me.Yscale_Max) - Me.PointSize, y)
+                                oG.FillPolygon(oSolidBrush, getPointArry(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)), Me.YAxisPoint(Me.Yscale_Max), 0, Me.PointSize * 4))
+                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(Me.Yscale_Max) - Me.PointSize, diaTip)
 
                             Else
-                                oG.FillPolygon(oSolidBrush, Me.getPointArry_3(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)), Me.YAxisPoint(DrawPoint(key)(p - 1).DiaValue), Me.PointSize * 4))
-                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint(key)(p - 1).DiaValue) - Me.PointSize, y)
+                                oG.FillPolygon(oSolidBrush, getPointArry(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)), Me.YAxisPoint(DrawPoint(key)(p - 1).DiaValue), 0, Me.PointSize * 4))
+                                AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint(key)(p - 1).DiaValue) - Me.PointSize, diaTip)
                             End If
 
                         End If
@@ -500,40 +497,40 @@ Partial Public Class BP_ScatterAVGChart
                 i += 1
             Next
             If Draw_normal_AVG_type = 1 Then
-                Dim k As Single
-                Dim m As Single
-                Dim CordinarySYS As Single
-                Dim CordinaryDIA As Single
+                Dim sysX As Single
+                Dim diaX As Single
+                Dim iSys As Single
+                Dim iDia As Single
                 ' Draw Sys AVG Points
                 oPen.Color = Color.Red
                 oSolidBrush.Color = Color.Red
-                For CordinarySYS = 0 To (SysAVGPoint.Count - 1)
+                For iSys = 0 To (SysAVGPoint.Count - 1)
 
-                    ' Each average marker sits at the centre of column CordinarySYS + 1, shifted
+                    ' Each average marker sits at the centre of column iSys + 1, shifted
                     ' left by PointSize2 so that a marker 2*PointSize2 wide is centred.
-                    k = Me.LBoundary + XPoint * CordinarySYS + XPoint / 2 - PointSize2
+                    sysX = Me.LBoundary + XPoint * iSys + XPoint / 2 - PointSize2
                     ' An average of zero or less gets no marker and, below, no connecting line on
                     ' either side.
-                    If SysAVGPoint(CordinarySYS) > 0 Then
-                        Select Case SysAVGPoint(CordinarySYS) > Me.Yscale_Max
-                            Case 1
-                                oG.FillRectangle(Me.oSolidBrush, k, Me.YAxisPoint(Me.Yscale_Max) - PointSize2, PointSize2 * 2, Me.PointSize2 * 2)
+                    If SysAVGPoint(iSys) > 0 Then
+                        Select Case SysAVGPoint(iSys) > Me.Yscale_Max
+                            Case True
+                                oG.FillRectangle(Me.oSolidBrush, sysX, Me.YAxisPoint(Me.Yscale_Max) - PointSize2, PointSize2 * 2, Me.PointSize2 * 2)
 
-                                AddAVGHashTable(k, Me.YAxisPoint(Me.Yscale_Max) - PointSize2, SysAVGPoint(CordinarySYS).ToString)
-                            Case 0
-                                oG.FillPolygon(oSolidBrush, getPointArry_0(k, YAxisPoint(SysAVGPoint(CordinarySYS)), PointSize2))
-                                AddAVGHashTable(k, Me.YAxisPoint(SysAVGPoint(CordinarySYS)) - PointSize2, SysAVGPoint(CordinarySYS).ToString)
+                                AddAVGHashTable(sysX, Me.YAxisPoint(Me.Yscale_Max) - PointSize2, SysAVGPoint(iSys).ToString)
+                            Case False
+                                oG.FillPolygon(oSolidBrush, getPointArry_diamond(sysX, YAxisPoint(SysAVGPoint(iSys)), PointSize2))
+                                AddAVGHashTable(sysX, Me.YAxisPoint(SysAVGPoint(iSys)) - PointSize2, SysAVGPoint(iSys).ToString)
                         End Select
                     End If
 
                     ' Joins this column's average to the next one, from this marker's centre to
                     ' the left edge of the next marker.
-                    If CordinarySYS < SysAVGPoint.Count - 1 Then
+                    If iSys < SysAVGPoint.Count - 1 Then
 
-                        If SysAVGPoint(CordinarySYS) > 0 AndAlso SysAVGPoint(CordinarySYS + 1) > 0 Then
+                        If SysAVGPoint(iSys) > 0 AndAlso SysAVGPoint(iSys + 1) > 0 Then
 
                             ' The line's ends are clamped to Yscale_Max; the stored averages stay.
-                            Dim y1 As Single = SysAVGPoint(CordinarySYS), y2 As Single = SysAVGPoint(CordinarySYS + 1)
+                            Dim y1 As Single = SysAVGPoint(iSys), y2 As Single = SysAVGPoint(iSys + 1)
                             If y1 > Me.Yscale_Max Then
                                 y1 = Me.Yscale_Max
                             End If
@@ -542,7 +539,7 @@ Partial Public Class BP_ScatterAVGChart
                                 y2 = Me.Yscale_Max
                             End If
 
-                            oG.DrawLine(oPen, k + Me.PointSize2, Me.YAxisPoint(y1), k + Me.XPoint, Me.YAxisPoint(y2))
+                            oG.DrawLine(oPen, sysX + Me.PointSize2, Me.YAxisPoint(y1), sysX + Me.XPoint, Me.YAxisPoint(y2))
                         End If
                     End If
                 Next
@@ -551,12 +548,12 @@ Partial Public Class BP_ScatterAVGChart
                 ' Draw Dia AVG Points
                 oPen.Color = Color.DarkBlue
                 oSolidBrush.Color = Color.DarkBlue
-                For CordinaryDIA = 0 To (DiaAVGPoint.Count - 1)
-                    m = Me.LBoundary + XPoint * CordinaryDIA + XPoint / 2 - PointSize2
+                For iDia = 0 To (DiaAVGPoint.Count - 1)
+                    diaX = Me.LBoundary + XPoint * iDia + XPoint / 2 - PointSize2
 
-                    If CordinaryDIA < DiaAVGPoint.Count - 1 Then
-                        If DiaAVGPoint(CordinaryDIA) > 0 AndAlso DiaAVGPoint(CordinaryDIA + 1) > 0 Then
-                            Dim y1 As Single = DiaAVGPoint(CordinaryDIA), y2 As Single = DiaAVGPoint(CordinaryDIA + 1)
+                    If iDia < DiaAVGPoint.Count - 1 Then
+                        If DiaAVGPoint(iDia) > 0 AndAlso DiaAVGPoint(iDia + 1) > 0 Then
+                            Dim y1 As Single = DiaAVGPoint(iDia), y2 As Single = DiaAVGPoint(iDia + 1)
                             If y1 > Me.Yscale_Max Then
 
                                 y1 = Me.Yscale_Max
@@ -564,18 +561,18 @@ Partial Public Class BP_ScatterAVGChart
                             If y2 > Me.Yscale_Max Then
                                 y2 = Me.Yscale_Max
                             End If
-                            oG.DrawLine(oPen, m + Me.PointSize2, Me.YAxisPoint(y1), m + Me.XPoint, Me.YAxisPoint(y2))
+                            oG.DrawLine(oPen, diaX + Me.PointSize2, Me.YAxisPoint(y1), diaX + Me.XPoint, Me.YAxisPoint(y2))
                         End If
                     End If
 
-                    If DiaAVGPoint(CordinaryDIA) > 0 Then
+                    If DiaAVGPoint(iDia) > 0 Then
 
-                        Select Case DiaAVGPoint(CordinaryDIA) > Me.Yscale_Max
-                            Case 1
-                                oG.FillRectangle(Me.oSolidBrush, m, Me.YAxisPoint(Me.Yscale_Max) - PointSize2, PointSize2 * 2, Me.PointSize2 * 2)
+                        Select Case DiaAVGPoint(iDia) > Me.Yscale_Max
+                            Case True
+                                oG.FillRectangle(Me.oSolidBrush, diaX, Me.YAxisPoint(Me.Yscale_Max) - PointSize2, PointSize2 * 2, Me.PointSize2 * 2)
 
-                            Case 0
-                                oG.FillRectangle(Me.oSolidBrush, m, Me.YAxisPoint(DiaAVGPoint(CordinaryDIA)) - PointSize2, PointSize2 * 2, Me.PointSize2 * 2)
+                            Case False
+                                oG.FillRectangle(Me.oSolidBrush, diaX, Me.YAxisPoint(DiaAVGPoint(iDia)) - PointSize2, PointSize2 * 2, Me.PointSize2 * 2)
 
                         End Select
 
@@ -621,7 +618,7 @@ Partial Public Class BP_ScatterAVGChart
                         oG.FillPolygon(oSolidBrush, getPointArry_left(s, YAxisPoint(DiaMinPoint(l)), 10))
                         oPen.Color = Color.Green
                         oG.DrawLine(oPen, s + 10, YAxisPoint(DiaAVGPoint(l)) - PointSize + 3, s + 10, YAxisPoint(DiaMinPoint(l)))
-                        oG.DrawString(DiaMinPoint(l), oFont, oSolidBrush_Min, s + PointSize2 * 5, YAxisPoint(DiaMinPoint(l) - 0))
+                        oG.DrawString(DiaMinPoint(l), oFont, oSolidBrush_Min, s + PointSize2 * 5, YAxisPoint(DiaMinPoint(l)))
                         Me.oSolidBrush.Color = Color.Blue
                         Me.PointSize = 3
                         oG.FillPolygon(oSolidBrush, getPointArry(s, YAxisPoint(DiaAVGPoint(l)), 10))
@@ -663,7 +660,7 @@ Partial Public Class BP_ScatterAVGChart
                         oG.FillPolygon(oSolidBrush, getPointArry_left(s, YAxisPoint(SysMinPoint(l)), -10))
                         oPen.Color = Color.Green
                         oG.DrawLine(oPen, s - 10, YAxisPoint(SysAVGPoint(l)) - PointSize + 3, s - 10, YAxisPoint(SysMinPoint(l)))
-                        oG.DrawString(SysMinPoint(l), oFont, oSolidBrush_Min, s - PointSize2 * 5 * 2, YAxisPoint(SysMinPoint(l) - 0))
+                        oG.DrawString(SysMinPoint(l), oFont, oSolidBrush_Min, s - PointSize2 * 5 * 2, YAxisPoint(SysMinPoint(l)))
                         Me.oSolidBrush.Color = Color.Blue
                         Me.PointSize = 3
                         oG.FillPolygon(oSolidBrush, getPointArry(s, YAxisPoint(SysAVGPoint(l)), -10))
@@ -682,11 +679,9 @@ Partial Public Class BP_ScatterAVGChart
 
 
                 oSolidBrush.Color = Sys_AVGPointColor
-                Dim hbKeys = DrawPoint_HeartBeat.Keys()
-
                 i = 1
 
-                For Each key As String In hbKeys
+                For Each key As String In DrawPoint_HeartBeat.Keys
                     oSolidBrush.Color = Me.LabelColor
                     Dim labelwidth = oG.MeasureString(key, oFont).Width
 
@@ -700,15 +695,15 @@ Partial Public Class BP_ScatterAVGChart
                     End If
 
                     Dim pointDivider As Single = XPoint / (DrawPoint_HeartBeat(key).Count + 1)
-                    Dim x As String
+                    Dim heartBeatTip As String
                     PointSize = 1
                     For p = 1 To DrawPoint_HeartBeat(key).Count
-                        If DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue > 0 AndAlso DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue > 0 Then
+                        If DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue > 0 Then
 
                             Me.oSolidBrush.Color = Color.LightSeaGreen
                             oG.FillEllipse(Me.oSolidBrush, Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue) - Me.PointSize, Me.PointSize * 4, Me.PointSize * 4)
-                            x = DrawPoint_HeartBeat(key)(p - 1).MDate + " " + DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue.ToString()
-                            AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue) - Me.PointSize, x)
+                            heartBeatTip = DrawPoint_HeartBeat(key)(p - 1).MDate + " " + DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue.ToString()
+                            AddHashTable(Me.LBoundary + (pointDivider * (p) + Me.XPoint * (i - 1)) - Me.PointSize, Me.YAxisPoint(DrawPoint_HeartBeat(key)(p - 1).HeartBeatValue) - Me.PointSize, heartBeatTip)
 
                         End If
                     Next
@@ -718,25 +713,24 @@ Partial Public Class BP_ScatterAVGChart
                 Next
 
 
-                Dim m As Single
-                Dim CordinaryAVG As Single
+                Dim avgX As Single
+                Dim iAVG As Single
                 oPen.Color = Color.DarkBlue
-                Dim MaxAVG_X = HeartBeat_AVG_Point.Count - 1
-                For CordinaryAVG = 0 To MaxAVG_X
-                    m = Me.LBoundary + XPoint * CordinaryAVG + XPoint / 2 - PointSize2
+                For iAVG = 0 To HeartBeat_AVG_Point.Count - 1
+                    avgX = Me.LBoundary + XPoint * iAVG + XPoint / 2 - PointSize2
 
-                    If CordinaryAVG < HeartBeat_AVG_Point.Count - 1 Then
-                        If HeartBeat_AVG_Point(CordinaryAVG) > 0 AndAlso HeartBeat_AVG_Point(CordinaryAVG + 1) > 0 Then
-                            oG.DrawLine(oPen, m + Me.PointSize2, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG)), m + Me.XPoint, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG + 1)))
+                    If iAVG < HeartBeat_AVG_Point.Count - 1 Then
+                        If HeartBeat_AVG_Point(iAVG) > 0 AndAlso HeartBeat_AVG_Point(iAVG + 1) > 0 Then
+                            oG.DrawLine(oPen, avgX + Me.PointSize2, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG)), avgX + Me.XPoint, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG + 1)))
                         End If
                     End If
 
-                    If HeartBeat_AVG_Point(CordinaryAVG) > 0 Then
+                    If HeartBeat_AVG_Point(iAVG) > 0 Then
 
                         ' Each heart-rate average is a 4 px cross centred on the column.
-                        oG.DrawLine(oPen, m + Me.PointSize2 - 2, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG)) - 2, m + Me.PointSize2 + 2, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG)) + 2)
-                        oG.DrawLine(oPen, m + Me.PointSize2 - 2, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG)) + 2, m + Me.PointSize2 + 2, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG)) - 2)
-                        AddAVGHashTable(m, Me.YAxisPoint(HeartBeat_AVG_Point(CordinaryAVG)) - PointSize2, HeartBeat_AVG_Point(CordinaryAVG).ToString)
+                        oG.DrawLine(oPen, avgX + Me.PointSize2 - 2, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG)) - 2, avgX + Me.PointSize2 + 2, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG)) + 2)
+                        oG.DrawLine(oPen, avgX + Me.PointSize2 - 2, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG)) + 2, avgX + Me.PointSize2 + 2, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG)) - 2)
+                        AddAVGHashTable(avgX, Me.YAxisPoint(HeartBeat_AVG_Point(iAVG)) - PointSize2, HeartBeat_AVG_Point(iAVG).ToString)
 
                     End If
 
@@ -773,7 +767,7 @@ Partial Public Class BP_ScatterAVGChart
                         oG.FillPolygon(oSolidBrush, getPointArry_left(s, YAxisPoint(HeartBeat_Min_Point(l)), 0))
                         oPen.Color = Color.Green
                         oG.DrawLine(oPen, s, YAxisPoint(HeartBeat_AVG_Point(l)) - PointSize2, s, YAxisPoint(HeartBeat_Min_Point(l)))
-                        oG.DrawString(HeartBeat_Min_Point(l), oFont, oSolidBrush_Min, s + PointSize2 * 5, YAxisPoint(HeartBeat_Min_Point(l) - 0))
+                        oG.DrawString(HeartBeat_Min_Point(l), oFont, oSolidBrush_Min, s + PointSize2 * 5, YAxisPoint(HeartBeat_Min_Point(l)))
                         Me.oSolidBrush.Color = Color.Blue
                         Me.PointSize = 3
                         oG.FillPolygon(oSolidBrush, getPointArry(s, YAxisPoint(HeartBeat_AVG_Point(l)), 0))
@@ -837,11 +831,11 @@ Partial Public Class BP_ScatterAVGChart
             Me.YUnitLabel = CUShort(Me.YUnitLabel / MaxyDivInteger)
 
 
-        ElseIf Me.IfFixMaxY = False Then
+        Else
             ' Auto mode rounds up to the next value of the leading digit. 137 becomes 200, 95
             ' becomes 100, 8 becomes 9 and 0 becomes 1, so the scale is never zero. A value
             ' already on a round number, such as 200, still moves up to 300.
-            Dim y0 As UShort = System.Math.Round(CDbl(y))
+            Dim y0 As UShort = Math.Round(y)
             Dim y_first As UShort = CInt(Mid(y0.ToString, 1, 1))
             MaxY = CInt(CStr(y_first + 1) + StrDup(y0.ToString.Length - 1, "0"))
         End If
@@ -851,11 +845,10 @@ Partial Public Class BP_ScatterAVGChart
 
 
     Private Function YAxisPoint(ByVal y As Single) As Single
-        Dim ChartHeight As Object = Me.PictureMain.Height - (Me.UBoundary + Me.DBoundary)
         ' Converts a reading to a pixel row. Value 0 sits on the bottom edge of the plot area and
         ' Yscale_Max sits on UBoundary. With a height of 400, UBoundary 20, DBoundary 50 and
         ' Yscale_Max 300, YPoint is 1.1 and a value of 100 lands at 20 + 330 - 110 = 240.
-        YAxisPoint = Me.UBoundary + (ChartHeight - (y * Me.YPoint))
+        YAxisPoint = Me.UBoundary + ((Me.PictureMain.Height - (Me.UBoundary + Me.DBoundary)) - (y * Me.YPoint))
     End Function
     Private Sub AddHashTable(ByVal x As Single, ByVal y As Single, ByVal str As String)
         ' Every pixel of a PointSize*2 square becomes its own key, because the mouse lookup needs
@@ -889,7 +882,7 @@ Partial Public Class BP_ScatterAVGChart
         ' Keeps the tooltip inside the picture. With a 400 px picture, x 380 and width 60, the
         ' overflow is 40, so the label is placed at 380 - 70 = 310. Otherwise it sits 30 px left
         ' of the cursor.
-        Dim d As Integer = CUShort(x + w) - Me.PictureMain.Width
+        Dim d As Integer = x + w - Me.PictureMain.Width
         If d > 0 Then
             MouseLabelX = x - (30 + d)
         Else
@@ -898,7 +891,7 @@ Partial Public Class BP_ScatterAVGChart
     End Function
 
     Private Function MouseLabelY(ByVal y As UShort, ByVal h As UShort) As Short
-        Dim d As Integer = CUShort(y + h) - Me.PictureMain.Height
+        Dim d As Integer = y + h - Me.PictureMain.Height
         If d > 0 Then
             MouseLabelY = y - 26
         Else
@@ -930,25 +923,11 @@ Partial Public Class BP_ScatterAVGChart
     End Sub
 
     ''' <summary>
-    ''' The diastolic reading marker of mode 1: a triangle size px wide centred at (x, y).
-    ''' </summary>
-    Private Function getPointArry_3(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
-        Return getPointArry(x, y, 0, size)
-    End Function
-
-    ''' <summary>
     ''' The systolic average marker: a diamond that fills the box from x to x + 2 * size, centred
     ''' on row y, as large as the diastolic average's square beside it.
     ''' </summary>
-    Private Function getPointArry_0(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
+    Private Function getPointArry_diamond(ByVal x As Single, ByVal y As Single, ByVal size As Single) As PointF()
         Return New PointF() {New PointF(x, y), New PointF(x + size, y - size), New PointF(x + 2 * size, y), New PointF(x + size, y + size)}
-    End Function
-
-    ''' <summary>
-    ''' The legend's systolic-average symbol: getPointArry_0's diamond centred at (x, y).
-    ''' </summary>
-    Private Function getPointArry2(ByVal x As Single, ByVal y As Single) As PointF()
-        Return getPointArry_0(x - PointSize2, y, PointSize2)
     End Function
 
     Private Sub BP_ScatterAVGChart_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
