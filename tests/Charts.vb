@@ -1,6 +1,9 @@
 Imports System.IO
 Imports System.Reflection
 
+' libgdiplus under Mono does not bear two charts measuring text on two threads at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' What a host does with a chart, and what a person sees of it: its picture and its tip.
 ''' </summary>
